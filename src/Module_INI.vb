@@ -16,10 +16,9 @@ Module Module_INI
 
         With Form1
             If values.ContainsKey("ViewMode") Then .ViewMode = values("ViewMode")
-            If values.ContainsKey("GraphType") Then
-                Dim rb() As Control = .Panel1.Controls.Find(values("GraphType"), False)
-                If rb.Length > 0 AndAlso TypeOf rb(0) Is RadioButton Then CType(rb(0), RadioButton).Checked = True
-            End If
+            For Each rb As RadioButton In GraphTypeButtons()
+                If values.ContainsKey("GraphType") AndAlso rb.Name = values("GraphType") Then rb.Checked = True
+            Next
             If values.ContainsKey("Zoom") Then .tkbar_Zoom.Value = CInt(Val(values("Zoom")))
             If values.ContainsKey("Left") Then .Left = CInt(Val(values("Left")))
             If values.ContainsKey("Top") Then .Top = CInt(Val(values("Top")))
@@ -29,10 +28,17 @@ Module Module_INI
         End With
     End Sub
 
+    ''' <summary>
+    ''' The graph-type buttons, saved as the name of the checked one.
+    ''' </summary>
+    Private Function GraphTypeButtons() As RadioButton()
+        Return {Form1.rb_Quality, Form1.rb_Signal, Form1.rb_Detect, Form1.rb_QualityAndDetect}
+    End Function
+
     Friend Sub Save_INI()
         With Form1
             Dim GraphType As String = ""
-            For Each rb As RadioButton In {.rb_Quality, .rb_Signal, .rb_Detect, .rb_QualityAndDetect}
+            For Each rb As RadioButton In GraphTypeButtons()
                 If rb.Checked Then GraphType = rb.Name
             Next
             IO.File.WriteAllLines(INI_FilePath, { _

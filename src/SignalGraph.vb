@@ -72,7 +72,6 @@ Friend Class SignalGraph
         Dim w As Integer = Math.Max(1, pbox.ClientSize.Width)
         Dim h As Integer = Math.Max(1, pbox.ClientSize.Height)
         Dim channels As Boolean = (Form1.ViewMode = "Channels")
-        If GraphColors Is Nothing Then InitGraphColors()
 
         Dim bmp As New Bitmap(w, h)
         DrawnPoints.Clear()
