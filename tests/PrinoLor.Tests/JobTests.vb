@@ -211,8 +211,8 @@ Public Class JobTests
         Dim slotsFile As String = Path.Combine(Application.StartupPath, "OutputSlots.txt")
         Dim shipped As String = File.ReadAllText(slotsFile)
         File.WriteAllLines(slotsFile, {"# test slots", "900, Alpha", "9x9, Alpha", "901, Nowhere", "902, Beta"})
-        ' Another program's view of the slots file; markers show which slots are written.
-        Using fs As New FileStream(Pribevel.Slots.FilePath, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+        ' Another program's unbuffered view of the slots file; markers show which slots are written.
+        Using fs As New FileStream(Pribevel.Slots.FilePath, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
             fs.SetLength(4000)
             Dim slot = Function(n As Integer) As Single
                            Dim b(3) As Byte
@@ -220,17 +220,18 @@ Public Class JobTests
                            fs.Read(b, 0, 4)
                            Return BitConverter.ToSingle(b, 0)
                        End Function
-            For Each n As Integer In {9, 901}
+            For Each n As Integer In {9, 901, 902}
                 fs.Position = 4 * n
                 fs.Write(BitConverter.GetBytes(123.0F), 0, 4)
             Next
+            fs.Flush()
             WriteScan(Alpha, Beta)
             Dim f As Form1 = StartForm()
             Try
                 WaitFor(Function() slot(902) = 600)
-                Assert.Equal(1000, slot(900))
-                Assert.Equal(0, slot(901))
-                Assert.Equal(123, slot(9))
+                Assert.Equal(1000.0F, slot(900))
+                Assert.Equal(0.0F, slot(901))
+                Assert.Equal(123.0F, slot(9))
             Finally
                 f.Close()
                 File.WriteAllText(slotsFile, shipped)
