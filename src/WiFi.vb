@@ -11,14 +11,17 @@ Module WiFi
     End Sub
     Private Sub GetListiWifiConnection()
         Dim interfaceList As WLAN_INTERFACE_INFO_LIST
+        ' Outside the Try, so the Finally frees the list and closes the handle whatever fails.
+        Dim ptr As IntPtr = IntPtr.Zero
+        Dim opened As Boolean
 
         Try
             ' A return value of 0 means success. The client version requested is 1, and the
             ' version the service agrees to is stored in negotiatedVersion.
-            Dim result As Boolean = WlanOpenHandle(1, IntPtr.Zero, negotiatedVersion, clientHandle) = 0
+            opened = WlanOpenHandle(1, IntPtr.Zero, negotiatedVersion, clientHandle) = 0
+            Dim result As Boolean = opened
 
             If result Then
-                Dim ptr As IntPtr = IntPtr.Zero
                 result = WlanEnumInterfaces(clientHandle, IntPtr.Zero, ptr) = 0
 
                 If result Then
@@ -58,15 +61,16 @@ Module WiFi
                             End If
                         Next
                     End If
-
-                    If ptr <> IntPtr.Zero Then
-                        WlanFreeMemory(ptr)
-                    End If
                 End If
-
-                WlanCloseHandle(clientHandle, IntPtr.Zero)
             End If
         Catch exception As Exception
+        Finally
+            If ptr <> IntPtr.Zero Then
+                WlanFreeMemory(ptr)
+            End If
+            If opened Then
+                WlanCloseHandle(clientHandle, IntPtr.Zero)
+            End If
         End Try
     End Sub
 
@@ -90,8 +94,12 @@ Module WiFi
         Dim sLanProflieName As String = ""
         Dim sKey As String = ""
         Dim sProfileXml As String = ""
+        Dim opened As Boolean
 
         Try
+            ' The scan closes its handle when it ends, so the profile and connect calls open their own.
+            opened = WlanOpenHandle(1, IntPtr.Zero, negotiatedVersion, clientHandle) = 0
+            If Not opened Then Exit Sub
             sLanProflieName = "this is wifi lan name"
             sKey = "this is a key to connect wifi"
 
@@ -118,10 +126,13 @@ Module WiFi
                     ' The connection is attempted only when the profile was accepted.
                     If reason = WlanReasonCode.Success Then
                         Dim connectionParamsInPtr As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(connectionParams))
-                        Marshal.StructureToPtr(connectionParams, connectionParamsInPtr, True)
+                        Marshal.StructureToPtr(connectionParams, connectionParamsInPtr, False)
                         Dim InterfaceGuidPtr As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(InterfaceGuid))
-                        Marshal.StructureToPtr(InterfaceGuid, InterfaceGuidPtr, True)
+                        Marshal.StructureToPtr(InterfaceGuid, InterfaceGuidPtr, False)
                         Dim errorCode As Integer = CInt(WlanConnect(clientHandle.ToInt32, InterfaceGuidPtr, connectionParamsInPtr, IntPtr.Zero))
+                        Marshal.DestroyStructure(connectionParamsInPtr, GetType(WlanConnectionParameters))
+                        Marshal.FreeHGlobal(connectionParamsInPtr)
+                        Marshal.FreeHGlobal(InterfaceGuidPtr)
 
                         If errorCode <> 0 Then
                         End If
@@ -136,10 +147,13 @@ Module WiFi
 
                     If reason = WlanReasonCode.Success Then
                         Dim connectionParamsInPtr As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(connectionParams))
-                        Marshal.StructureToPtr(connectionParams, connectionParamsInPtr, True)
+                        Marshal.StructureToPtr(connectionParams, connectionParamsInPtr, False)
                         Dim InterfaceGuidPtr As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(InterfaceGuid))
-                        Marshal.StructureToPtr(InterfaceGuid, InterfaceGuidPtr, True)
+                        Marshal.StructureToPtr(InterfaceGuid, InterfaceGuidPtr, False)
                         Dim errorCode As Integer = CInt(WlanConnect(clientHandle.ToInt32, InterfaceGuidPtr, connectionParamsInPtr, IntPtr.Zero))
+                        Marshal.DestroyStructure(connectionParamsInPtr, GetType(WlanConnectionParameters))
+                        Marshal.FreeHGlobal(connectionParamsInPtr)
+                        Marshal.FreeHGlobal(InterfaceGuidPtr)
 
                         If errorCode <> 0 Then
                         End If
@@ -151,6 +165,10 @@ Module WiFi
             End Select
         Catch exception As Exception
 
+        Finally
+            If opened Then
+                WlanCloseHandle(clientHandle, IntPtr.Zero)
+            End If
         End Try
     End Sub
 End Module
