@@ -179,7 +179,7 @@ Module Module_Networks
                         Supports80Plus80Mhz = ac.Capabilities.Supports80Plus80Mhz
 
                         ' 80 * 2.5 is the Double 200, stored as the Integer 200. It becomes the
-                        ' MaxRate text "200 Mbps", or "400 Mbps" for 80+80.
+                        ' MaxRate text "200 Mbps", or "400 Mbps" for 160 and 80+80.
                         Dim Mhz As Integer = 80 * 2.5
 
                         Dim MainChannel, SecondChannel, AdditionalChannel As UInteger
@@ -192,7 +192,7 @@ Module Module_Networks
                         SecondChannel = MainChannel + If(SecondChannelLower, -4, 4)
 
                         ' The 20/40, 80 and 160 MHz widths all show only the primary channel. Only
-                        ' 80+80 lists two channels and doubles the rate.
+                        ' 80+80 lists two channels; 160 and 80+80 double the rate.
                         Select Case ac.Operations.ChannelWidth
                             Case IeParser.TypeACSettings.VHTOperations.VHTChannelWidth.TwentyOrForty
                                 NetworkDataArray(i).Channel = MainChannel.ToString
@@ -202,6 +202,7 @@ Module Module_Networks
 
                             Case IeParser.TypeACSettings.VHTOperations.VHTChannelWidth.OneSixty
                                 NetworkDataArray(i).Channel = MainChannel.ToString
+                                Mhz *= 2
 
                             Case IeParser.TypeACSettings.VHTOperations.VHTChannelWidth.EightyPlusEighty
                                 NetworkDataArray(i).Channel = MainChannel.ToString & " + " & SecondChannel.ToString
@@ -244,9 +245,7 @@ Module Module_Networks
                             Dim ChF As UInteger = wlBssEntry.BaseEntry.chCenterFrequency
                             Dim Ch As Integer = CenterFrequencyToChannel(ChF)
                             NetworkDataArray(i).Channel = Ch.ToString
-                            ' This branch stores the rate without the " Mbps" suffix that the n
-                            ' and AC branches append.
-                            NetworkDataArray(i).MaxRate = FindMaxRate(wlBssEntry.BaseEntry.wlanRateSet.Rates)
+                            NetworkDataArray(i).MaxRate = FindMaxRate(wlBssEntry.BaseEntry.wlanRateSet.Rates).ToString & " Mbps"
                         End If
                     End If
                 Next

@@ -43,7 +43,7 @@ Public Class JobTests
                             Assert.Matches("^\d\d:\d\d:\d\d$", texts(12))
                             Return String.Join("|", texts.Where(Function(t, i) i <> 4 AndAlso i <> 11 AndAlso i <> 12))
                         End Function
-            Assert.Equal("|CoffeeShop|-48 dB|100 %|1|54|802.11g|IEEE80211_Open|None|Infrastructure|00-03-93-11-22-33|Apple, Inc.|||", cells("CoffeeShop"))
+            Assert.Equal("|CoffeeShop|-48 dB|100 %|1|54 Mbps|802.11g|IEEE80211_Open|None|Infrastructure|00-03-93-11-22-33|Apple, Inc.|||", cells("CoffeeShop"))
             Assert.Equal("|HomeNet_N|-55 dB|90 %|6 + 2|260 Mbps|802.11n|RSNA_PSK|CCMP|Infrastructure|00-14-6C-3A-01-02|NETGEAR|||", cells("HomeNet_N"))
             Assert.Equal("|Office_5G|-67 dB|66 %|36|200 Mbps|802.11ac|RSNA|CCMP|Infrastructure|00-17-9A-44-10-20|D-Link Corporation|TP-LINK|Archer C7|Wireless Router Archer C7", cells("Office_5G"))
         Finally
