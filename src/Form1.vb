@@ -308,7 +308,10 @@ Partial Public Class Form1
             g.Clear(Color.White)
             'draw a bordered rectangle filled with the graph color
             g.DrawRectangle(Pens.Black, New Rectangle(2, 1, 10, 12))
-            g.FillRectangle(New SolidBrush(SignalGraph1.GraphColors(i)), New Rectangle(2, 1, 10, 12))
+            Using brush As New SolidBrush(SignalGraph1.GraphColors(i))
+                g.FillRectangle(brush, New Rectangle(2, 1, 10, 12))
+            End Using
+            g.Dispose()
             'add the new image to the image array
             ImageList1.Images.Add(NewImage)
         Next
