@@ -103,12 +103,11 @@ Module Module_Networks
             ' This decay pass runs before the lists are read, so LastDetection still holds the
             ' time from the previous call. A network counts as present only if it was seen less
             ' than 1000 ms ago.
-            For A As Integer = 0 To NetworkDataArray.Length - 1
+            For i As Integer = 0 To NetworkDataArray.Length - 1
 
-                Dim i As Integer = A
                 ' Simulated "Fake network N" records skip the decay, so they keep the values the
                 ' simulation gives them.
-                If NetworkDataArray(A).SSID.StartsWith("Fake") Then Continue For
+                If NetworkDataArray(i).SSID.StartsWith("Fake") Then Continue For
 
                 Dim delta As TimeSpan = Now.Subtract(NetworkDataArray(i).LastDetection)
                 If delta.TotalMilliseconds < 1000 Then
@@ -180,9 +179,9 @@ Module Module_Networks
 
                         ' 80 * 2.5 is the Double 200, stored as the Integer 200. It becomes the
                         ' MaxRate text "200 Mbps", or "400 Mbps" for 160 and 80+80.
-                        Dim Mhz As Integer = 80 * 2.5
+                        Dim Rate As Integer = 80 * 2.5
 
-                        Dim MainChannel, SecondChannel, AdditionalChannel As UInteger
+                        Dim MainChannel, SecondChannel As UInteger
                         Dim SecondChannelLower As Boolean
 
                         MainChannel = ac.PrimaryChannel
@@ -202,14 +201,14 @@ Module Module_Networks
 
                             Case IeParser.TypeACSettings.VHTOperations.VHTChannelWidth.OneSixty
                                 NetworkDataArray(i).Channel = MainChannel.ToString
-                                Mhz *= 2
+                                Rate *= 2
 
                             Case IeParser.TypeACSettings.VHTOperations.VHTChannelWidth.EightyPlusEighty
                                 NetworkDataArray(i).Channel = MainChannel.ToString & " + " & SecondChannel.ToString
-                                Mhz *= 2
+                                Rate *= 2
 
                         End Select
-                        NetworkDataArray(i).MaxRate = Mhz.ToString & " Mbps"
+                        NetworkDataArray(i).MaxRate = Rate.ToString & " Mbps"
                     Else
 
                         '--------------------------------------------------------------------------------------- 802.11 n
@@ -361,7 +360,6 @@ Module Module_Networks
     End Function
 
     Private Function GetSequentialNetName() As String
-        Static SequentialNetIndex As Integer = 0
         Dim A() As String = {"MyHomeNetwork", "Area 51", "FBI_AP1", "Do not touch", "SecureAP", "NotForYou", "TheBeerStore", "hack_me", "Access Denied", "Excalibur", "Not Found", "Your neighbor"}
         ' Rounding Rnd() * (Length - 1) picks the first and last names about half as often as the
         ' others.
