@@ -81,7 +81,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub btm_ChangeMode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_ChangeMode.Click
+    Private Sub btn_ChangeMode_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_ChangeMode.Click
         ' Any value other than "Channels", including Nothing, switches to "Channels".
         ' EnableDisableControls treats every other value as graph mode.
         If ViewMode = "Channels" Then
@@ -150,7 +150,6 @@ Partial Public Class Form1
         If rb_Signal.Checked Then SignalGraph1.GraphType = GraphTypes.Signal
         If rb_Detect.Checked Then SignalGraph1.GraphType = GraphTypes.Detections
         If rb_QualityAndDetect.Checked Then SignalGraph1.GraphType = GraphTypes.QualityAndDetections
-        Return
     End Sub
 
     Private Sub pbox_Graph_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pbox_Graph.MouseClick
@@ -351,11 +350,10 @@ Partial Public Class Form1
         End If
 
         '==================================== UPDATE SUBITEMS
-        For Row_i As Integer = 0 To NetworkDataArray.Length - 1
+        For Net As Integer = 0 To NetworkDataArray.Length - 1
             ' The display row comes from the sort order, while the colour follows the network
             ' index. For example, with 8 colours network 10 uses image 2 wherever its row is.
-            Dim row As Integer = GetSortedIndex(Row_i)
-            Dim Net As Integer = Row_i
+            Dim row As Integer = GetSortedIndex(Net)
 
             UpdateListViewItem(row, 1, NetworkDataArray(Net).SSID)
             UpdateListViewItem(row, 2, NetworkDataArray(Net).RSSI.ToString("0") & " dB")
@@ -377,7 +375,7 @@ Partial Public Class Form1
 
             'select and color the square images, depending on line in list
             ListView1.Items(row).Checked = NetworkDataArray(Net).Checked
-            ListView1.Items(row).ImageIndex = Row_i Mod SignalGraph1.NumGraphColors
+            ListView1.Items(row).ImageIndex = Net Mod SignalGraph1.NumGraphColors
         Next
 
         ' ===================================== Set Selected line =============
