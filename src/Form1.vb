@@ -96,25 +96,25 @@ Partial Public Class Form1
     Private Sub btn_Channels_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_Channels.Click
         ' Cycles 1-14, 32-68, 96-144, 149-177 and back. 149 and any unexpected value fall to Case
         ' Else, which resets to 1-14.
-        Select Case FirsVisibleChannel
+        Select Case FirstVisibleChannel
             Case 1 'Bands 2.4 Ghz
-                FirsVisibleChannel = 32
+                FirstVisibleChannel = 32
                 LastVisibleChannel = 68
             Case 32 'Band 5.2 Ghz
-                FirsVisibleChannel = 96
+                FirstVisibleChannel = 96
                 LastVisibleChannel = 144
             Case 96 'Band 5.8 Ghz
-                FirsVisibleChannel = 149
+                FirstVisibleChannel = 149
                 LastVisibleChannel = 177
             Case Else
-                FirsVisibleChannel = 1
+                FirstVisibleChannel = 1
                 LastVisibleChannel = 14
         End Select
         ShowVisibleChannels()
     End Sub
 
     Private Sub ShowVisibleChannels()
-        btn_Channels.Text = "Channels" & vbCrLf & FirsVisibleChannel.ToString & " " & LastVisibleChannel.ToString
+        btn_Channels.Text = "Channels" & vbCrLf & FirstVisibleChannel.ToString & " " & LastVisibleChannel.ToString
     End Sub
 
 
@@ -434,11 +434,11 @@ Partial Public Class Form1
 
     Private Sub ListView1_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles ListView1.ColumnClick
         ' ordine...
-        sort_columnn_index = e.Column
+        sort_column_index = e.Column
 
         ' Header text carries a two-character prefix: "> " for ascending, "< " for descending.
         ' Substring(2) relies on exactly one prefix being present.
-        Dim new_sorting_column As ColumnHeader = ListView1.Columns(sort_columnn_index)
+        Dim new_sorting_column As ColumnHeader = ListView1.Columns(sort_column_index)
 
         ' Determine sort order.
         If m_SortingColumn Is Nothing Then

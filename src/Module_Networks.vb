@@ -26,9 +26,9 @@ Module Module_Networks
     ''' <summary>
     ''' 0 sorts by detection order. 1 to 17 select the columns listed in SortNetworksByColumn.
     ''' </summary>
-    Friend sort_columnn_index As Integer = 0
+    Friend sort_column_index As Integer = 0
     '--------------------------------------------------- Limiti di canali in Form1
-    Friend FirsVisibleChannel As Integer = 1
+    Friend FirstVisibleChannel As Integer = 1
     ''' <summary>
     ''' Bounds the channels picked for simulated networks.
     ''' </summary>
@@ -389,9 +389,9 @@ Module Module_Networks
     End Function
 
     Private Function GetChannelFromPhy(ByVal PhyType As String) As String
-        ' Picks a channel between FirsVisibleChannel and LastVisibleChannel. For 802.11n, channels
+        ' Picks a channel between FirstVisibleChannel and LastVisibleChannel. For 802.11n, channels
         ' above 10 drop by 10, so 13 becomes "3 + 7".
-        Dim ch As Integer = FirsVisibleChannel + (Rnd() * (LastVisibleChannel - FirsVisibleChannel))
+        Dim ch As Integer = FirstVisibleChannel + (Rnd() * (LastVisibleChannel - FirstVisibleChannel))
         If PhyType = "802.11n" Then
             If ch > 10 Then ch -= 10
             Return ch.ToString + " + " + (ch + 4).ToString
@@ -458,7 +458,7 @@ Module Module_Networks
     End Function
 
     Friend Sub SortNetworks()
-        SortNetworks(sort_columnn_index, sort_order)
+        SortNetworks(sort_column_index, sort_order)
         Form1.ListView1.Refresh()
     End Sub
 

@@ -61,7 +61,7 @@ Friend Class SignalGraph
     End Function
 
     Private Function ChannelToX(ByVal ch As Single, ByVal w As Integer) As Single
-        Return (ch - FirsVisibleChannel + 1) * w / (LastVisibleChannel - FirsVisibleChannel + 2)
+        Return (ch - FirstVisibleChannel + 1) * w / (LastVisibleChannel - FirstVisibleChannel + 2)
     End Function
 
 #End Region
@@ -101,9 +101,9 @@ Friend Class SignalGraph
         Next
         If channels Then
             ' 5 GHz channels are four numbers apart.
-            Dim stp As Integer = If(FirsVisibleChannel > 14, 4, 1)
+            Dim stp As Integer = If(FirstVisibleChannel > 14, 4, 1)
             Using f As New Font("Microsoft Sans Serif", 7)
-                For ch As Integer = FirsVisibleChannel To LastVisibleChannel Step stp
+                For ch As Integer = FirstVisibleChannel To LastVisibleChannel Step stp
                     Dim x As Single = ChannelToX(ch, w)
                     g.DrawLine(Pens.LightGray, x, 0, x, h)
                     g.DrawString(ch.ToString, f, Brushes.Gray, x + 1, h - 12)
@@ -133,14 +133,14 @@ Friend Class SignalGraph
 
     ''' <summary>
     ''' A curve over the network's channels as high as its value: one channel +/- 2, or "a + b"
-    ''' from a - 2 to b + 2. Empty outside FirsVisibleChannel..LastVisibleChannel.
+    ''' from a - 2 to b + 2. Empty outside FirstVisibleChannel..LastVisibleChannel.
     ''' </summary>
     Private Function ChannelPoints(ByVal net As Integer, ByVal w As Integer, ByVal h As Integer) As PointF()
         Dim parts() As String = (NetworkDataArray(net).Channel & "").Split("+"c)
         Dim lo As Single = Math.Min(Val(parts(0)), Val(parts(parts.Length - 1)))
         Dim hi As Single = Math.Max(Val(parts(0)), Val(parts(parts.Length - 1)))
         Dim pts As New List(Of PointF)
-        If lo < FirsVisibleChannel OrElse hi > LastVisibleChannel Then Return pts.ToArray
+        If lo < FirstVisibleChannel OrElse hi > LastVisibleChannel Then Return pts.ToArray
 
         Dim top As Single = ValueToY(SelectData(NetworkDataArray(net)), h)
         For ch As Single = lo - 2 To hi + 2 Step 0.25

@@ -21,7 +21,7 @@ Module TestHelpers
         ' One scan drops what the stand-in read for an earlier test and reads the new file.
         ScanNetworks()
         NetworkDataArray = {}
-        sort_columnn_index = 0
+        sort_column_index = 0
         sort_order = SortOrder.Ascending
         SignalGraph1.History.Clear()
         SignalGraph1.SelectedGraph = -1
