@@ -7,9 +7,9 @@ Module WiFi
     Private InterfaceGuid As Guid
     Friend NetList As String
     Friend Sub GetWiFiList()
-        GetListiWifiConnection()
+        GetListWifiConnection()
     End Sub
-    Private Sub GetListiWifiConnection()
+    Private Sub GetListWifiConnection()
         Dim interfaceList As WLAN_INTERFACE_INFO_LIST
         ' Outside the Try, so the Finally frees the list and closes the handle whatever fails.
         Dim ptr As IntPtr = IntPtr.Zero
@@ -91,7 +91,7 @@ Module WiFi
     End Function
 
     Private Sub Wifi_SetProfile(ByVal connType As DOT11_AUTH_ALGORITHM, ByVal sNetSSId As String)
-        Dim sLanProflieName As String = ""
+        Dim sLanProfileName As String = ""
         Dim sKey As String = ""
         Dim sProfileXml As String = ""
         Dim opened As Boolean
@@ -100,12 +100,12 @@ Module WiFi
             ' The scan closes its handle when it ends, so the profile and connect calls open their own.
             opened = WlanOpenHandle(1, IntPtr.Zero, negotiatedVersion, clientHandle) = 0
             If Not opened Then Exit Sub
-            sLanProflieName = "this is wifi lan name"
+            sLanProfileName = "this is wifi lan name"
             sKey = "this is a key to connect wifi"
 
             Dim connectionParams As New WlanConnectionParameters
             connectionParams.wlanConnectionMode = WlanConnectionMode.Profile
-            connectionParams.profile = sLanProflieName
+            connectionParams.profile = sLanProfileName
             connectionParams.dot11SsidPtr = IntPtr.Zero
             connectionParams.desiredBssidListPtr = IntPtr.Zero
             connectionParams.dot11BssType = Dot11BssType.Infrastructure
@@ -117,7 +117,7 @@ Module WiFi
                 Case DOT11_AUTH_ALGORITHM.DOT11_AUTH_ALGO_80211_OPEN
                     ' {0} fills both the profile name and the SSID name, so the profile name must
                     ' equal the network's SSID.
-                    sProfileXml = String.Format("<?xml version=""1.0""?><WLANProfile xmlns=""http://www.microsoft.com/networking/WLAN/profile/v1""><name>{0}</name><SSIDConfig><SSID><name>{0}</name></SSID></SSIDConfig><connectionType>ESS</connectionType><MSM><security><authEncryption><authentication>open</authentication><encryption>WEP</encryption><useOneX>false</useOneX></authEncryption><sharedKey><keyType>networkKey</keyType><protected>false</protected><keyMaterial>{1}</keyMaterial></sharedKey><keyIndex>0</keyIndex></security></MSM></WLANProfile>", sLanProflieName, sKey)
+                    sProfileXml = String.Format("<?xml version=""1.0""?><WLANProfile xmlns=""http://www.microsoft.com/networking/WLAN/profile/v1""><name>{0}</name><SSIDConfig><SSID><name>{0}</name></SSID></SSIDConfig><connectionType>ESS</connectionType><MSM><security><authEncryption><authentication>open</authentication><encryption>WEP</encryption><useOneX>false</useOneX></authEncryption><sharedKey><keyType>networkKey</keyType><protected>false</protected><keyMaterial>{1}</keyMaterial></sharedKey><keyIndex>0</keyIndex></security></MSM></WLANProfile>", sLanProfileName, sKey)
 
                     Dim reason As WlanReasonCode
 
@@ -139,7 +139,7 @@ Module WiFi
                     End If
 
                 Case DOT11_AUTH_ALGORITHM.DOT11_AUTH_ALGO_RSNA_PSK
-                    sProfileXml = String.Format("<?xml version=""1.0""?><WLANProfile xmlns=""http://www.microsoft.com/networking/WLAN/profile/v1""><name>{0}</name><SSIDConfig><SSID><name>{0}</name></SSID></SSIDConfig><connectionType>ESS</connectionType><connectionMode>auto</connectionMode><autoSwitch>false</autoSwitch><MSM><security><authEncryption><authentication>WPAPSK</authentication><encryption>TKIP</encryption><useOneX>false</useOneX></authEncryption><sharedKey><keyType>passPhrase</keyType><protected>false</protected><keyMaterial>{1}</keyMaterial></sharedKey></security></MSM></WLANProfile>", sLanProflieName, sKey)
+                    sProfileXml = String.Format("<?xml version=""1.0""?><WLANProfile xmlns=""http://www.microsoft.com/networking/WLAN/profile/v1""><name>{0}</name><SSIDConfig><SSID><name>{0}</name></SSID></SSIDConfig><connectionType>ESS</connectionType><connectionMode>auto</connectionMode><autoSwitch>false</autoSwitch><MSM><security><authEncryption><authentication>WPAPSK</authentication><encryption>TKIP</encryption><useOneX>false</useOneX></authEncryption><sharedKey><keyType>passPhrase</keyType><protected>false</protected><keyMaterial>{1}</keyMaterial></sharedKey></security></MSM></WLANProfile>", sLanProfileName, sKey)
 
                     Dim reason As WlanReasonCode
 
