@@ -1,5 +1,5 @@
 ''' <summary>
-''' The rules the jobs rest on: information elements, channels, rates and the sort comparison.
+''' The rules the form's features rest on: information elements, channels, rates and the sort comparison.
 ''' </summary>
 Public Class RuleTests
 

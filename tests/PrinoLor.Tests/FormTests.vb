@@ -1,7 +1,7 @@
 ''' <summary>
-''' One test for each job of the program, through My.Forms' Form1 as the program runs it.
+''' One test for each thing the program does, through My.Forms' Form1 as the program runs it.
 ''' </summary>
-Public Class JobTests
+Public Class FormTests
 
     Private Const Alpha As String = "Alpha | 00-03-93-11-22-33 | -50 | 2412 | ERP | 1, 54 | RSNA_PSK | CCMP |"
     Private Const Beta As String = "Beta | 00-14-6C-3A-01-02 | -70 | 2462 | ERP | 1, 11 | WPA_PSK | TKIP |"
